@@ -386,7 +386,7 @@ Partial Public Class CopyChangedFilesMainForm
                         ' The cache file sits next to the executable. Any load failure, a
                         ' missing file included, starts an empty document with a comparecache
                         ' root.
-                        xmlDoc.Load(ExeFilePath & "\comparecache.xml")
+                        xmlDoc.Load(ExeFilePath & Path.DirectorySeparatorChar & "comparecache.xml")
                         xmlElem = xmlDoc.Item("comparecache")
                     Catch ex As Exception
                         Dim xmlNew As Xml.XmlDeclaration
@@ -412,7 +412,7 @@ Partial Public Class CopyChangedFilesMainForm
                         Application.DoEvents()
 
                         If Me.RadioButton_CompareBinary.Checked AndAlso Not Me.CheckBox_TestRun.Checked Then
-                            xmlDoc.Save(ExeFilePath & "\comparecache.xml")
+                            xmlDoc.Save(ExeFilePath & Path.DirectorySeparatorChar & "comparecache.xml")
                         End If
                     End If
 
@@ -426,10 +426,10 @@ Partial Public Class CopyChangedFilesMainForm
                                 ' GetFileInfo gets only the file name and resolves it against
                                 ' the current directory set here. The previous directory is
                                 ' restored at the end of the run.
-                                My.Computer.FileSystem.CurrentDirectory = s.Substring(0, s.LastIndexOf("\"))
+                                My.Computer.FileSystem.CurrentDirectory = s.Substring(0, s.LastIndexOf(Path.DirectorySeparatorChar))
                                 ' The test is strictly later than the picker value, so a file
                                 ' written exactly at that moment is not copied.
-                                If My.Computer.FileSystem.GetFileInfo(s.Substring(s.LastIndexOf("\") + 1)).LastWriteTime > Me.DateTimePickerChangedAfterDate.Value Then
+                                If My.Computer.FileSystem.GetFileInfo(s.Substring(s.LastIndexOf(Path.DirectorySeparatorChar) + 1)).LastWriteTime > Me.DateTimePickerChangedAfterDate.Value Then
                                     bCopyFile = True
 
                                     ' Skip-if-present is checked here, in date mode only.
@@ -514,11 +514,11 @@ Partial Public Class CopyChangedFilesMainForm
                                 ElseIf Not Me.CheckBox_TestRun.Checked Then
                                     Dim CopyAnyway As Boolean = False
 
-                                    My.Computer.FileSystem.CurrentDirectory = s.Substring(0, s.LastIndexOf("\"))
+                                    My.Computer.FileSystem.CurrentDirectory = s.Substring(0, s.LastIndexOf(Path.DirectorySeparatorChar))
                                     ' CreateDirectory builds every missing level and does
                                     ' nothing if the folder exists.
-                                    My.Computer.FileSystem.CreateDirectory(r.Substring(0, r.LastIndexOf("\")))
-                                    My.Computer.FileSystem.CurrentDirectory = r.Substring(0, r.LastIndexOf("\"))
+                                    My.Computer.FileSystem.CreateDirectory(r.Substring(0, r.LastIndexOf(Path.DirectorySeparatorChar)))
+                                    My.Computer.FileSystem.CurrentDirectory = r.Substring(0, r.LastIndexOf(Path.DirectorySeparatorChar))
                                     strSource = ExtendedPathAndUNCsahre(s)
                                     strDestination = ExtendedPathAndUNCsahre(r)
                                     ' The API result is not kept; the outcome is read from
@@ -636,7 +636,7 @@ Partial Public Class CopyChangedFilesMainForm
 
             ' This final save also writes the entries added since the last timed save.
             If Me.RadioButton_CompareBinary.Checked AndAlso Not Me.CheckBox_TestRun.Checked Then
-                xmlDoc.Save(ExeFilePath & "\comparecache.xml")
+                xmlDoc.Save(ExeFilePath & Path.DirectorySeparatorChar & "comparecache.xml")
             End If
 
             AddLogItem(Date.Now.ToShortDateString() & ": Total files copied: " & intFilesCopied & " files copied")
@@ -688,8 +688,8 @@ Partial Public Class CopyChangedFilesMainForm
         Else
             Try
                 Dim lLimit As Int64 = Int64.Parse(Me.TextBox_SkipIfFileIsLargerThan.Text, Globalization.NumberStyles.Number)
-                My.Computer.FileSystem.CurrentDirectory = Filepath.Substring(0, Filepath.LastIndexOf("\"))
-                If My.Computer.FileSystem.GetFileInfo(Filepath.Substring(Filepath.LastIndexOf("\") + 1)).Length > lLimit Then
+                My.Computer.FileSystem.CurrentDirectory = Filepath.Substring(0, Filepath.LastIndexOf(Path.DirectorySeparatorChar))
+                If My.Computer.FileSystem.GetFileInfo(Filepath.Substring(Filepath.LastIndexOf(Path.DirectorySeparatorChar) + 1)).Length > lLimit Then
                     Return True
                 Else
                     Return False
@@ -711,7 +711,7 @@ Partial Public Class CopyChangedFilesMainForm
         If Me.TextBoxExcludedFiles.Text.Trim = String.Empty Then
             Return False
         Else
-            Dim strOnlyFilename As String = Filepath.Substring(Filepath.LastIndexOf("\") + 1)
+            Dim strOnlyFilename As String = Filepath.Substring(Filepath.LastIndexOf(Path.DirectorySeparatorChar) + 1)
             Dim strSplitArray() As String = TextBoxExcludedFiles.Text.Split(";"c)
             Dim intCounter As Integer
             For intCounter = strSplitArray.GetLowerBound(0) To strSplitArray.GetUpperBound(0)
@@ -744,29 +744,29 @@ Partial Public Class CopyChangedFilesMainForm
         End If
 
         If Me.RadioButton_AppendToFilename.Checked Then
-            Dim strFilename As String = Filepath.Substring(Filepath.LastIndexOf("\") + 1)
+            Dim strFilename As String = Filepath.Substring(Filepath.LastIndexOf(Path.DirectorySeparatorChar) + 1)
             Dim strFilepath As String = Filepath.Substring(Me.TextBoxFrom.Text.Length)
             strFilepath = strFilepath.Substring(0, Len(strFilepath) - Len(strFilename))
-            strReturnDir = strReceivingDir & "\" & strFilepath & strToDirDateAppend & strFilename
+            strReturnDir = strReceivingDir & Path.DirectorySeparatorChar & strFilepath & strToDirDateAppend & strFilename
         End If
 
         If Me.RadioButton_AppendToZIP.Checked Then
-            strReturnDir = strExtraDir.Substring(0, strExtraDir.LastIndexOf("\"))
+            strReturnDir = strExtraDir.Substring(0, strExtraDir.LastIndexOf(Path.DirectorySeparatorChar))
         End If
 
         Dim blStartsSlash As Boolean = False
-        If strReturnDir.StartsWith("\\") Then
+        If strReturnDir.StartsWith(New String(Path.DirectorySeparatorChar, 2)) Then
             blStartsSlash = True
         End If
 
         ' Joining the parts doubles some backslashes. Each pass halves a run, so two passes
         ' collapse runs of up to four. A UNC start would be collapsed too, so the saved flag
         ' restores the leading "\\".
-        strReturnDir = strReturnDir.Replace("\\", "\")
-        strReturnDir = strReturnDir.Replace("\\", "\")
+        strReturnDir = strReturnDir.Replace(New String(Path.DirectorySeparatorChar, 2), Path.DirectorySeparatorChar)
+        strReturnDir = strReturnDir.Replace(New String(Path.DirectorySeparatorChar, 2), Path.DirectorySeparatorChar)
 
         If blStartsSlash Then
-            strReturnDir = "\" & strReturnDir
+            strReturnDir = Path.DirectorySeparatorChar & strReturnDir
         End If
 
         ' Tries name-2.ext, name-3.ext and so on, and takes the first that does not exist.
@@ -823,7 +823,7 @@ Partial Public Class CopyChangedFilesMainForm
             blEndsWithSlash = True
             ' TextBoxTo.Text is non-empty here because of the guard above, so reading its last
             ' character cannot fail.
-            If TextBoxTo.Text.Substring(TextBoxTo.Text.Length - 1, 1) <> "\" Then
+            If TextBoxTo.Text.Substring(TextBoxTo.Text.Length - 1, 1) <> Path.DirectorySeparatorChar Then
                 blEndsWithSlash = False
             End If
 
@@ -831,9 +831,9 @@ Partial Public Class CopyChangedFilesMainForm
 
             If RadioButton_AppendToDir.Checked Then
                 If Not blEndsWithSlash Then
-                    LabelToDirExample.Text &= "\"
+                    LabelToDirExample.Text &= Path.DirectorySeparatorChar
                 End If
-                LabelToDirExample.Text &= strToDirDateAppend & "\"
+                LabelToDirExample.Text &= strToDirDateAppend & Path.DirectorySeparatorChar
             End If
 
             ' Captured after the directory-mode suffix but before the filename and ZIP
@@ -842,7 +842,7 @@ Partial Public Class CopyChangedFilesMainForm
 
             If RadioButton_AppendToFilename.Checked Then
                 If Not blEndsWithSlash Then
-                    LabelToDirExample.Text &= "\"
+                    LabelToDirExample.Text &= Path.DirectorySeparatorChar
                 End If
                 ' In filename mode the stamp gets a trailing '_', which ReceivingPath uses as
                 ' it is, giving "<stamp>_x.txt".
@@ -854,14 +854,14 @@ Partial Public Class CopyChangedFilesMainForm
 
             If RadioButton_AppendToZIP.Checked Then
                 If Not blEndsWithSlash Then
-                    LabelToDirExample.Text &= "\"
+                    LabelToDirExample.Text &= Path.DirectorySeparatorChar
                 End If
                 ' Without a stamp the archive is named after the settings file up to its first
                 ' '.', so backup.csf gives backup.zip. Each settings file then keeps updating
                 ' one archive. With a stamp the name changes with the stamp.
                 If strToDirDateAppend = String.Empty Then
                     If AppSettingsFile.SettingsFilepath() <> String.Empty Then
-                        strToDirDateAppend = AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf("\") + 1)
+                        strToDirDateAppend = AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar) + 1)
                         strToDirDateAppend = strToDirDateAppend.Substring(0, strToDirDateAppend.IndexOf("."))
                     Else
                         strToDirDateAppend = "CopyChangedFiles"
@@ -872,10 +872,10 @@ Partial Public Class CopyChangedFilesMainForm
 
             ' Collapses doubled backslashes but keeps a UNC start: "\\srv\share\\x" becomes
             ' "\\srv\share\x".
-            If LabelToDirExample.Text.Length > 2 AndAlso LabelToDirExample.Text.Substring(0, 2) = "\\" Then
-                LabelToDirExample.Text = "\" & LabelToDirExample.Text.Replace("\\", "\")
+            If LabelToDirExample.Text.Length > 2 AndAlso LabelToDirExample.Text.Substring(0, 2) = New String(Path.DirectorySeparatorChar, 2) Then
+                LabelToDirExample.Text = Path.DirectorySeparatorChar & LabelToDirExample.Text.Replace(New String(Path.DirectorySeparatorChar, 2), Path.DirectorySeparatorChar)
             Else
-                LabelToDirExample.Text = LabelToDirExample.Text.Replace("\\", "\")
+                LabelToDirExample.Text = LabelToDirExample.Text.Replace(New String(Path.DirectorySeparatorChar, 2), Path.DirectorySeparatorChar)
             End If
         End If
     End Sub
@@ -913,7 +913,7 @@ Partial Public Class CopyChangedFilesMainForm
         If AppSettingsFile.SettingsFilepath() <> String.Empty Then
             AppSettingsFile.SaveSettings()
             ' A copy of the current settings is also kept next to the executable.
-            AppSettingsFile.SaveSettingsAs(ExeFilePath & "\copychangedfiles_lastsettings.cfs")
+            AppSettingsFile.SaveSettingsAs(ExeFilePath & Path.DirectorySeparatorChar & "copychangedfiles_lastsettings.cfs")
         End If
     End Sub
 
@@ -958,8 +958,9 @@ Partial Public Class CopyChangedFilesMainForm
             Dim cmdLine() As String = Environment.GetCommandLineArgs()
             ExeFilePath = Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase)
 
-            If ExeFilePath.Substring(0, 6) = "file:\" Then
-                ExeFilePath = ExeFilePath.Substring(6, ExeFilePath.Length - 6)
+            ' The CodeBase's folder reads "file:\C:\folder" on Windows and "file:/folder" elsewhere.
+            If ExeFilePath.Substring(0, 6) = "file:" & Path.DirectorySeparatorChar Then
+                ExeFilePath = ExeFilePath.Substring(5).TrimStart("\"c)
             End If
 
             ' Settings come from the command-line file if one is given. Otherwise they come
@@ -967,7 +968,7 @@ Partial Public Class CopyChangedFilesMainForm
             ' lastsettings.csf in the executable folder.
             Dim strSave As String = Me.getHKEYValueString("lastsaveplace")
 
-            If strSave = String.Empty Then strSave = ExeFilePath & "\lastsettings.csf"
+            If strSave = String.Empty Then strSave = ExeFilePath & Path.DirectorySeparatorChar & "lastsettings.csf"
 
             ' A missing command-line settings file ends the program instead of falling back to
             ' other settings.
@@ -985,7 +986,7 @@ Partial Public Class CopyChangedFilesMainForm
 
             AppSettingsFile = New AppSettings(strSave)
 
-            UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf("\") + 1) & ".")
+            UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar) + 1) & ".")
 
             ' The update check and its prompt run only on interactive starts, so unattended
             ' runs never wait on a dialog.
@@ -1206,14 +1207,14 @@ Partial Public Class CopyChangedFilesMainForm
     Private Sub SaveAsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveAsToolStripMenuItem.Click
         SaveFileDialog.Filter = "Copy Changed Files Settings *.csf|*.csf"
         If AppSettingsFile.SettingsFilepath() <> String.Empty Then
-            SaveFileDialog.InitialDirectory = AppSettingsFile.SettingsFilepath().Substring(0, AppSettingsFile.SettingsFilepath().LastIndexOf("\"))
+            SaveFileDialog.InitialDirectory = AppSettingsFile.SettingsFilepath().Substring(0, AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar))
         Else
             SaveFileDialog.InitialDirectory = ExeFilePath
         End If
         If SaveFileDialog.ShowDialog() = Windows.Forms.DialogResult.OK Then
             If SaveFileDialog.FileName <> String.Empty Then
                 AppSettingsFile.SaveSettingsAs(SaveFileDialog.FileName)
-                UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf("\") + 1) & ".")
+                UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar) + 1) & ".")
             End If
         End If
     End Sub
@@ -1221,7 +1222,7 @@ Partial Public Class CopyChangedFilesMainForm
     Private Sub OpenToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenToolStripMenuItem.Click
         OpenFileDialog.Filter = "Copy Changed Files Settings *.csf|*.csf"
         If AppSettingsFile.SettingsFilepath() <> String.Empty Then
-            OpenFileDialog.InitialDirectory = AppSettingsFile.SettingsFilepath().Substring(0, AppSettingsFile.SettingsFilepath().LastIndexOf("\"))
+            OpenFileDialog.InitialDirectory = AppSettingsFile.SettingsFilepath().Substring(0, AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar))
         Else
             OpenFileDialog.InitialDirectory = ExeFilePath
         End If
@@ -1233,7 +1234,7 @@ Partial Public Class CopyChangedFilesMainForm
                 ' scan follows.
                 AppSettingsFile.SetLoading(True)
                 LoadSettingsToFormControls()
-                UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf("\") + 1) & ".")
+                UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar) + 1) & ".")
                 If Not AppSettingsFile.IsLoading() Then InitiateNewScan()
             End If
         End If
@@ -1388,7 +1389,7 @@ Partial Public Class CopyChangedFilesMainForm
         RadioButton_SkipFile.Checked = False
         DateTimePickerChangedAfterDate.Value = DateSerial(Now.Year, Now.Month, Now.Day)
         AppSettingsFile = New AppSettings()
-        UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf("\") + 1) & ".")
+        UpdateFormTitleToReflectSavedFilename("Settings: " & AppSettingsFile.SettingsFilepath().Substring(AppSettingsFile.SettingsFilepath().LastIndexOf(Path.DirectorySeparatorChar) + 1) & ".")
         UpdateIcon()
         ' The scanning thread ignores requests while settings load, so loading is cleared
         ' before the scan is requested.
@@ -1411,8 +1412,8 @@ Partial Public Class CopyChangedFilesMainForm
     Public Sub doUpdateCheckThreaded()
         Dim wc As System.Net.WebClient = New System.Net.WebClient
         Try
-            wc.DownloadFile("https://copychangedfiles.example/version.txt", ExeFilePath & "\version.txt")
-            If My.Computer.FileSystem.ReadAllText(ExeFilePath & "\version.txt") <> String.Format("Copy Changed Files Vers. {0}", My.Application.Info.Version.ToString) Then
+            wc.DownloadFile("https://copychangedfiles.example/version.txt", ExeFilePath & Path.DirectorySeparatorChar & "version.txt")
+            If My.Computer.FileSystem.ReadAllText(ExeFilePath & Path.DirectorySeparatorChar & "version.txt") <> String.Format("Copy Changed Files Vers. {0}", My.Application.Info.Version.ToString) Then
                 If Me.InvokeRequired Then
                     Dim d As UpdateFilesCountThreadedDelegate = New UpdateFilesCountThreadedDelegate(AddressOf AskToDownloadUpdate)
                     Me.Invoke(d)
@@ -1420,7 +1421,7 @@ Partial Public Class CopyChangedFilesMainForm
                     AskToDownloadUpdate()
                 End If
             End If
-            My.Computer.FileSystem.DeleteFile(ExeFilePath & "\version.txt")
+            My.Computer.FileSystem.DeleteFile(ExeFilePath & Path.DirectorySeparatorChar & "version.txt")
         Catch ex As Exception
         End Try
     End Sub
@@ -1430,9 +1431,9 @@ Partial Public Class CopyChangedFilesMainForm
     ''' reused on later starts.
     ''' </summary>
     Private Sub CheckForUpdates()
-        Dim UpdateSettings As AppSettings = New AppSettings(ExeFilePath & "\updatesettings.csf")
+        Dim UpdateSettings As AppSettings = New AppSettings(ExeFilePath & Path.DirectorySeparatorChar & "updatesettings.csf")
         UpdateSettings.SetLoading(False)
-        If Not My.Computer.FileSystem.FileExists(ExeFilePath & "\updatesettings.csf") Then
+        If Not My.Computer.FileSystem.FileExists(ExeFilePath & Path.DirectorySeparatorChar & "updatesettings.csf") Then
             If MessageBox.Show("Do you want Copy Changed Files to check for updates when it starts?", "Check for updates", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                 UpdateSettings.SetSetting("CheckForUpdates", True)
             Else
