@@ -1584,13 +1584,32 @@ Partial Public Class CopyChangedFilesMainForm
         For Each instance As Process In allProc
             ' Any process with the same name, other than this one, counts as a running
             ' instance.
-            If Process.GetCurrentProcess().ProcessName = instance.ProcessName And
+            If Process.GetCurrentProcess().ProcessName = ProgramName(instance) And
             Not (Process.GetCurrentProcess().Id = instance.Id) Then
                 Return True
             End If
         Next
 
         Return False
+    End Function
+
+    ''' <summary>
+    ''' Mono names its own process after the program but another one after the runtime
+    ''' (mono-sgen); that process's command line names the program it runs. Mono also reads a
+    ''' name only when asked, so a process that ended since GetProcesses has none.
+    ''' </summary>
+    Private Function ProgramName(ByVal instance As Process) As String
+        Try
+            Dim strCommandLine As String = "/proc/" & instance.Id & "/cmdline"
+            If instance.ProcessName.StartsWith("mono") AndAlso File.Exists(strCommandLine) Then
+                For Each strArgument As String In File.ReadAllText(strCommandLine).Split(ControlChars.NullChar)
+                    If strArgument.EndsWith(".exe") Then Return Path.GetFileNameWithoutExtension(strArgument)
+                Next
+            End If
+            Return instance.ProcessName
+        Catch ex As Exception
+            Return String.Empty
+        End Try
     End Function
 
     Private Sub CheckBox_SaveLogFile_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CheckBox_SaveLogFile.CheckedChanged
