@@ -1399,7 +1399,7 @@ Partial Public Class CopyChangedFilesMainForm
 
     Private Sub AskToDownloadUpdate()
         If MessageBox.Show("A new version of Copy Changed Files is available. Do you want to download it now?", "New version available", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-            Process.Start("https://copychangedfiles.example/download")
+            Process.Start("explorer.exe", "https://copychangedfiles.example/download")
             Me.Close()
         End If
     End Sub
@@ -1621,7 +1621,7 @@ Partial Public Class CopyChangedFilesMainForm
     End Sub
 
     Private Sub Button_OpenLogFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button_OpenLogFile.Click
-        Process.Start(Path.GetTempPath & "logitems.txt")
+        Process.Start("explorer.exe", """" & Path.GetTempPath & "logitems.txt" & """")
     End Sub
 
     ''' <summary>
