@@ -1463,11 +1463,12 @@ Partial Public Class CopyChangedFilesMainForm
 
     ''' <summary>
     ''' Saving the current date when the box is ticked covers a picker that is never changed
-    ''' afterwards. ValueChanged keeps the value current from then on.
+    ''' afterwards. ValueChanged keeps the value current from then on. While settings load, the
+    ''' saved date is still to be read into the picker, so it is left as it is.
     ''' </summary>
     Private Sub CheckBox_SaveTime_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CheckBox_SaveTime.CheckedChanged
         AppSettingsFile.SetSetting("CheckBox_SaveTime", CheckBox_SaveTime.Checked)
-        If CheckBox_SaveTime.Checked Then
+        If CheckBox_SaveTime.Checked AndAlso Not AppSettingsFile.IsLoading() Then
             AppSettingsFile.SetSetting("DateTimePickerChangedAfterDate", DateTimePickerChangedAfterDate.Value.ToString())
         End If
     End Sub
