@@ -25,9 +25,21 @@ Public Module Program
             ' First: the windows of the programs run in this process stay on the display under their
             ' last text, and this test looks for a window by its text.
             Run("job 18: a second start closes", AddressOf WindowTests.SecondInstanceCloses)
+            Run("job 3: copies into a dated folder", AddressOf CopyTests.CopiesIntoADatedFolder)
+            Run("job 4: stamps the file names", AddressOf CopyTests.StampsTheFileNames)
+            Run("job 5: adds to a ZIP archive and updates it", AddressOf CopyTests.AddsToAZipArchive)
+            Run("job 6: compares by content", AddressOf CopyTests.ComparesByContent)
+            Run("job 7: overwrites, numbers or skips an existing file", AddressOf CopyTests.ExistingDestinationFiles)
+            Run("job 8: leaves out excluded names and files over the limit", AddressOf CopyTests.LeavesFilesOut)
+            Run("job 9: a test run copies nothing", AddressOf CopyTests.TestRunCopiesNothing)
+            Run("job 10: the cut-off moves after a run and is kept", AddressOf CopyTests.MovesTheCutOff)
+            Run("job 13: runs unattended, and closes on a missing file", AddressOf CopyTests.RunsUnattended)
             Run("job 1: starts with the window and asks about updates once", AddressOf WindowTests.StartsWithTheWindow)
             Run("job 2: folders and file types set the count to scan", AddressOf WindowTests.FoldersAndFileTypesSetTheCount)
             Run("job 14: settings files are saved, opened and kept", AddressOf WindowTests.SettingsFilesAreKept)
+            Run("job 11: a second click cancels a run", AddressOf CopyTests.CancelsARun)
+            Run("job 12: a failed copy shows the log, and Open log file opens it", AddressOf CopyTests.ShowsTheLogAfterAFailedCopy)
+            Run("job 16: Open destination folder", AddressOf CopyTests.OpensTheDestinationFolder)
             Run("job 15: Help > About shows name and version", AddressOf WindowTests.AboutShowsNameAndVersion)
         Finally
             For Each kvp As KeyValuePair(Of String, String) In saved

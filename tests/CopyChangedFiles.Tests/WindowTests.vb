@@ -4,13 +4,13 @@
 Public Module WindowTests
     Private Const MainForm As String = "CopyChangedFilesMainForm"
 
-    Private Function AwaitMessage(ByVal app As AppDriver, ByVal strCaption As String) As String
+    Public Function AwaitMessage(ByVal app As AppDriver, ByVal strCaption As String) As String
         WaitUntil(Function() app.Message(strCaption) IsNot Nothing, "the message box """ & strCaption & """")
         Return app.Message(strCaption)
     End Function
 
-    Private Sub WaitFor(ByVal app As AppDriver, ByVal strPath As String, ByVal strProperty As String, ByVal strExpected As String)
-        WaitUntil(Function() app.Read(strPath, strProperty) = strExpected, strPath & "." & strProperty & " = " & strExpected & " (it is " & app.Read(strPath, strProperty) & ")")
+    Public Sub WaitFor(ByVal app As AppDriver, ByVal strPath As String, ByVal strProperty As String, ByVal strExpected As String)
+        WaitUntil(Function() app.Read(strPath, strProperty) = strExpected, strPath & "." & strProperty & " = " & strExpected)
     End Sub
 
     Private Sub AnswerDialog(ByVal app As AppDriver, ByVal strDialog As String, ByVal strValue As String)
@@ -35,12 +35,12 @@ Public Module WindowTests
     ''' <summary>
     ''' The window with no update question; the registry names the given settings file.
     ''' </summary>
-    Private Function LaunchWithSettings(ByVal strSettingsFile As String) As AppDriver
+    Public Function LaunchWithSettings(ByVal strSettingsFile As String) As AppDriver
         File.WriteAllText(Path.Combine(ExeDir, "updatesettings.csf"), "CheckForUpdates=False")
         Return LaunchShown(strSettingsFile)
     End Function
 
-    Private Sub ExitProgram(ByVal app As AppDriver)
+    Public Sub ExitProgram(ByVal app As AppDriver)
         app.Click("ExitToolStripMenuItem")
         WaitUntil(Function() app.Ended(), "the program to end")
     End Sub
@@ -147,8 +147,7 @@ Public Module WindowTests
     Public Sub AboutShowsNameAndVersion()
         Dim app As AppDriver = LaunchWithSettings("")
         app.Click("AboutToolStripMenuItem")
-        WaitUntil(Function() app.Shown("AboutBox1"), "the About box")
-        Equal("Copy Changed Files", app.Read("AboutBox1.LabelProductName", "Text"), "product name")
+        WaitFor(app, "AboutBox1.LabelProductName", "Text", "Copy Changed Files")
         Equal("Version " & Version(), app.Read("AboutBox1.LabelVersion", "Text"), "version")
         app.Answer("AboutBox1", "OK")
         Check(Not app.Shown("AboutBox1"), "OK left the About box open")
