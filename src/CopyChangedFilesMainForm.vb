@@ -1413,7 +1413,10 @@ Partial Public Class CopyChangedFilesMainForm
         Dim wc As System.Net.WebClient = New System.Net.WebClient
         Try
             wc.DownloadFile("https://copychangedfiles.example/version.txt", ExeFilePath & Path.DirectorySeparatorChar & "version.txt")
-            If My.Computer.FileSystem.ReadAllText(ExeFilePath & Path.DirectorySeparatorChar & "version.txt") <> String.Format("Copy Changed Files Vers. {0}", My.Application.Info.Version.ToString) Then
+            Dim strVersion As String = My.Computer.FileSystem.ReadAllText(ExeFilePath & Path.DirectorySeparatorChar & "version.txt")
+            ' Deleted before the question: a Yes closes the form, whose closing aborts this thread.
+            My.Computer.FileSystem.DeleteFile(ExeFilePath & Path.DirectorySeparatorChar & "version.txt")
+            If strVersion <> String.Format("Copy Changed Files Vers. {0}", My.Application.Info.Version.ToString) Then
                 If Me.InvokeRequired Then
                     Dim d As UpdateFilesCountThreadedDelegate = New UpdateFilesCountThreadedDelegate(AddressOf AskToDownloadUpdate)
                     Me.Invoke(d)
@@ -1421,7 +1424,6 @@ Partial Public Class CopyChangedFilesMainForm
                     AskToDownloadUpdate()
                 End If
             End If
-            My.Computer.FileSystem.DeleteFile(ExeFilePath & Path.DirectorySeparatorChar & "version.txt")
         Catch ex As Exception
         End Try
     End Sub
