@@ -184,18 +184,6 @@ Public Module CopyTests
     End Sub
 
     ''' <summary>
-    ''' An explorer.exe first on PATH that records what the program hands it, a line a call.
-    ''' </summary>
-    Private Function ExplorerCalls() As String
-        Dim strCalls As String = Path.Combine(Work, "explorer", "calls.txt")
-        Dim strExplorer As String = WriteFile("explorer/explorer.exe", "#!/bin/sh" & vbLf & "echo ""$@"" >> '" & strCalls & "'" & vbLf)
-        Process.Start("chmod", "+x """ & strExplorer & """").WaitForExit()
-        Dim strPath As String = Environment.GetEnvironmentVariable("PATH")
-        If Not strPath.StartsWith(Path.GetDirectoryName(strExplorer)) Then Environment.SetEnvironmentVariable("PATH", Path.GetDirectoryName(strExplorer) & ":" & strPath)
-        Return strCalls
-    End Function
-
-    ''' <summary>
     ''' In binary mode, where the date controls stay disabled, hashing keeps the run long enough
     ''' for a second click.
     ''' </summary>
@@ -212,7 +200,9 @@ Public Module CopyTests
         app.Click("ButtonCopyChanges")
         WaitUntil(Function() app.Read("LabelStatus", "Text").StartsWith("Files processed:"), "the run")
         app.Click("ButtonCopyChanges")
-        WaitUntil(Function() app.Read("LabelStatus", "Text").StartsWith("Files Copied:"), "the run to stop")
+        ' The second click ends the run from inside it, and then the run ends itself: each logs its total.
+        Dim strLogFile As String = Path.Combine(Path.GetTempPath(), "logitems.txt")
+        WaitUntil(Function() Regex.Matches(File.ReadAllText(strLogFile), "Total files copied").Count = 2, "the run to stop")
         Dim intCopied As Integer = Directory.GetFiles(Target()).Length
         Check(intCopied > 0 AndAlso intCopied < 3000, intCopied & " of 3000 files copied")
         Equal("False", app.Read("DateTimePickerChangedAfterDate", "Enabled"), "the date after a run in binary mode")

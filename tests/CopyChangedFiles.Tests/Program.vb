@@ -40,6 +40,7 @@ Public Module Program
             Run("job 11: a second click cancels a run", AddressOf CopyTests.CancelsARun)
             Run("job 12: a failed copy shows the log, and Open log file opens it", AddressOf CopyTests.ShowsTheLogAfterAFailedCopy)
             Run("job 16: Open destination folder", AddressOf CopyTests.OpensTheDestinationFolder)
+            Run("job 17: updates are offered against the update site", AddressOf WindowTests.ChecksForUpdates)
             Run("job 15: Help > About shows name and version", AddressOf WindowTests.AboutShowsNameAndVersion)
         Finally
             For Each kvp As KeyValuePair(Of String, String) In saved
@@ -182,6 +183,18 @@ Public Module Program
         Directory.CreateDirectory(Path.GetDirectoryName(strFile))
         File.WriteAllText(strFile, strText)
         Return strFile
+    End Function
+
+    ''' <summary>
+    ''' An explorer.exe first on PATH that records what the program hands it, a line a call.
+    ''' </summary>
+    Public Function ExplorerCalls() As String
+        Dim strCalls As String = Path.Combine(Work, "explorer", "calls.txt")
+        Dim strExplorer As String = WriteFile("explorer/explorer.exe", "#!/bin/sh" & vbLf & "echo ""$@"" >> '" & strCalls & "'" & vbLf)
+        Process.Start("chmod", "+x """ & strExplorer & """").WaitForExit()
+        Dim strPath As String = Environment.GetEnvironmentVariable("PATH")
+        If Not strPath.StartsWith(Path.GetDirectoryName(strExplorer)) Then Environment.SetEnvironmentVariable("PATH", Path.GetDirectoryName(strExplorer) & ":" & strPath)
+        Return strCalls
     End Function
 
     Public Function Version() As String

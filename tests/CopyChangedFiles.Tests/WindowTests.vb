@@ -186,4 +186,59 @@ Public Module WindowTests
             Next
         End Try
     End Sub
+
+    Private ReadOnly siteOutput As Text.StringBuilder = New Text.StringBuilder()
+
+    ''' <summary>
+    ''' The update site's stand-in, serving version.txt with this text, once it listens; it
+    ''' reports each file served on standard error.
+    ''' </summary>
+    Private Function StartUpdateSite(ByVal strVersion As String) As Process
+        Dim info As ProcessStartInfo = New ProcessStartInfo("sh", """" & Path.Combine(ExeDir, "update-site.sh") & """ """ & strVersion & """")
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        siteOutput.Clear()
+        Dim site As Process = Process.Start(info)
+        Dim keep As DataReceivedEventHandler = Sub(sender, e)
+                                                   SyncLock siteOutput
+                                                       siteOutput.AppendLine(e.Data)
+                                                   End SyncLock
+                                               End Sub
+        AddHandler site.OutputDataReceived, keep
+        AddHandler site.ErrorDataReceived, keep
+        site.BeginOutputReadLine()
+        site.BeginErrorReadLine()
+        WaitUntil(Function() siteOutput.ToString().Contains("ACCEPT"), "the update site")
+        Return site
+    End Function
+
+    Public Sub ChecksForUpdates()
+        Dim strCalls As String = ExplorerCalls()
+        Dim strVersionFile As String = Path.Combine(ExeDir, "version.txt")
+        File.WriteAllText(Path.Combine(ExeDir, "updatesettings.csf"), "CheckForUpdates=True")
+        Dim site As Process = StartUpdateSite("Copy Changed Files Vers. 0.0.0.1")
+        Try
+            Dim app As AppDriver = Launch("")
+            Equal("A new version of Copy Changed Files is available. Do you want to download it now?", AwaitMessage(app, "New version available"), "the offer")
+            app.Answer("New version available", "Yes")
+            WaitUntil(Function() app.Ended(), "the window to close")
+        Finally
+            site.Kill()
+        End Try
+        Equal("https://copychangedfiles.example/download", File.ReadAllText(strCalls).Trim(), "what explorer.exe was handed")
+        Check(Not File.Exists(strVersionFile), "version.txt was left beside the exe")
+
+        site = StartUpdateSite("Copy Changed Files Vers. " & Version())
+        Try
+            Dim app As AppDriver = LaunchShown("")
+            WaitUntil(Function() siteOutput.ToString().Contains("FILE:version.txt") AndAlso Not File.Exists(strVersionFile), "the check")
+            ' A question would follow the download within moments.
+            Threading.Thread.Sleep(2000)
+            Check(app.Message("New version available") Is Nothing, "the program's own version was offered")
+            ExitProgram(app)
+        Finally
+            site.Kill()
+        End Try
+    End Sub
 End Module
