@@ -206,10 +206,7 @@ Public Module CopyTests
         Dim intCopied As Integer = Directory.GetFiles(Target()).Length
         Check(intCopied > 0 AndAlso intCopied < 3000, intCopied & " of 3000 files copied")
         Equal("False", app.Read("DateTimePickerChangedAfterDate", "Enabled"), "the date after a run in binary mode")
-        app.Click("ExitToolStripMenuItem")
-        AwaitMessage(app, "Save settings")
-        app.Answer("Save settings", "Yes")
-        WaitUntil(Function() app.Ended(), "the program to end")
+        ExitSaving(app)
     End Sub
 
     ''' <summary>

@@ -45,6 +45,16 @@ Public Module WindowTests
         WaitUntil(Function() app.Ended(), "the program to end")
     End Sub
 
+    ''' <summary>
+    ''' Exit with changed settings, answering Yes to saving them.
+    ''' </summary>
+    Public Sub ExitSaving(ByVal app As AppDriver)
+        app.Click("ExitToolStripMenuItem")
+        AwaitMessage(app, "Save settings")
+        app.Answer("Save settings", "Yes")
+        WaitUntil(Function() app.Ended(), "the program to end")
+    End Sub
+
     Public Sub StartsWithTheWindow()
         Dim strFrom As String = Path.GetDirectoryName(WriteFile("src/a.txt", "a"))
         File.WriteAllText(Path.Combine(ExeDir, "lastsettings.csf"), "TextBoxFrom=" & strFrom & vbLf & "TextBoxFileTypes=*.txt" & vbLf & "CheckBoxAppendTime=True" & vbLf)
@@ -91,10 +101,7 @@ Public Module WindowTests
         AnswerDialog(app, "FolderBrowserDialog", Work)
         WaitFor(app, "TextBoxTo", "Text", Work)
 
-        app.Click("ExitToolStripMenuItem")
-        AwaitMessage(app, "Save settings")
-        app.Answer("Save settings", "Yes")
-        WaitUntil(Function() app.Ended(), "the program to end")
+        ExitSaving(app)
     End Sub
 
     Public Sub SettingsFilesAreKept()
