@@ -51,6 +51,7 @@ Public Module Program
                          d.SetRegistry("lastsaveplace", strLastSavePlace)
                          Return Nothing
                      End Function)
+            Directory.Delete(Work, True)
         End Try
         Console.WriteLine("{0} passed, {1} failed", passed, failed)
         ' The threads of a program that a failure left open must not keep this process alive.
