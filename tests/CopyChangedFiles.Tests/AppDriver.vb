@@ -48,13 +48,19 @@ Public Class AppDriver
         Return Nothing
     End Function
 
-    Public Function Shown(ByVal strNameOrCaption As String) As Boolean
+    ''' <summary>
+    ''' False for Nothing, or for a window whose handle is gone.
+    ''' </summary>
+    Private Function IsShown(ByVal f As Form) As Boolean
         Try
-            Dim f As Form = OpenForm(strNameOrCaption)
             Return f IsNot Nothing AndAlso CBool(f.Invoke(New Func(Of Boolean)(Function() f.Visible)))
         Catch ex As Exception
             Return False
         End Try
+    End Function
+
+    Public Function Shown(ByVal strNameOrCaption As String) As Boolean
+        Return IsShown(OpenForm(strNameOrCaption))
     End Function
 
     ''' <summary>
@@ -111,7 +117,7 @@ Public Class AppDriver
     ''' </summary>
     Public Function Message(ByVal strCaption As String) As String
         Dim f As Form = OpenForm(strCaption)
-        If f Is Nothing OrElse Not Shown(strCaption) Then Return Nothing
+        If Not IsShown(f) Then Return Nothing
         Return CStr(f.GetType().GetField("msgbox_text", AllInstance).GetValue(f))
     End Function
 
@@ -133,8 +139,7 @@ Public Class AppDriver
     End Function
 
     Public Function DialogShown(ByVal strDialog As String) As Boolean
-        Dim f As Form = DialogWindow(Find(strDialog, Nothing))
-        Return f IsNot Nothing AndAlso CBool(f.Invoke(New Func(Of Boolean)(Function() f.Visible)))
+        Return IsShown(DialogWindow(Find(strDialog, Nothing)))
     End Function
 
     ''' <summary>
