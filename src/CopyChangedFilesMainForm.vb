@@ -521,19 +521,19 @@ Partial Public Class CopyChangedFilesMainForm
                                     My.Computer.FileSystem.CurrentDirectory = r.Substring(0, r.LastIndexOf(Path.DirectorySeparatorChar))
                                     strSource = ExtendedPathAndUNCsahre(s)
                                     strDestination = ExtendedPathAndUNCsahre(r)
-                                    ' The API result is not kept; the outcome is read from
-                                    ' LastDllError afterwards. bFailIfExists is False, so an
-                                    ' existing destination is overwritten. The extended paths
-                                    ' let the copy go past the classic 260-character limit.
+                                    ' A failed call is explained by LastDllError, which a
+                                    ' successful one may leave set, e.g. 183 after replacing
+                                    ' a file. bFailIfExists is False, so an existing
+                                    ' destination is overwritten. The extended paths let the
+                                    ' copy go past the classic 260-character limit.
                                     Err.Clear()
 
-                                    ' The result is checked through LastDllError below.
-                                    CopyFile(strSource, strDestination, False)
+                                    Dim blCopied As Boolean = CopyFile(strSource, strDestination, False)
 
                                     ' Codes are compared as strings. Any code not listed
                                     ' throws, and the Catch below logs it and counts it as an
                                     ' error. Code 80 falls through to a managed copy instead.
-                                    Dim strLastDllError As String = CStr(Err.LastDllError)
+                                    Dim strLastDllError As String = If(blCopied, "0", CStr(Err.LastDllError))
                                     Select Case strLastDllError
                                         Case "0"
                                             ' No Error

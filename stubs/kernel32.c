@@ -2,7 +2,8 @@
  * Stand-in for kernel32.dll's CopyFile, the one Windows call that the copy jobs make, for Mono on
  * a machine that is not Windows (App.config maps kernel32.dll to libkernel32.so beside the exe).
  * It takes the UTF-16 paths, drops the "\\?\" prefix, copies the bytes and leaves errno as the
- * Win32 code that the form reads through Err.LastDllError.
+ * Win32 code that the form reads through Err.LastDllError. As on Windows, a copy that replaces an
+ * existing file succeeds and still leaves ERROR_ALREADY_EXISTS as that code.
  */
 #include <errno.h>
 #include <fcntl.h>
@@ -17,6 +18,7 @@
 #define ERROR_PATH_NOT_FOUND 3
 #define ERROR_ACCESS_DENIED 5
 #define ERROR_FILE_EXISTS 80
+#define ERROR_ALREADY_EXISTS 183
 
 /* UTF-16 to UTF-8, without the extended-length prefix; the caller frees the result. */
 static char *to_utf8(const uint16_t *text)
@@ -65,9 +67,10 @@ int CopyFileW(const uint16_t *existing_file_name, const uint16_t *new_file_name,
 {
     char *source = to_utf8(existing_file_name);
     char *destination = to_utf8(new_file_name);
+    int existed = destination && access(destination, F_OK) == 0;
     int code = source && destination ? copy_bytes(source, destination, fail_if_exists) : ERROR_ACCESS_DENIED;
     free(source);
     free(destination);
-    errno = code;
+    errno = code == ERROR_SUCCESS && existed ? ERROR_ALREADY_EXISTS : code;
     return code == ERROR_SUCCESS;
 }

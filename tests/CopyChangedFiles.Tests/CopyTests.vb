@@ -120,7 +120,7 @@ Public Module CopyTests
         WriteSource()
         WriteFile("out/a.txt", "kept")
         Job()
-        RunJob()
+        Equal(2, CopiesIn(RunJob()), "copies, one over an existing file")
         Equal("a", File.ReadAllText(Target("a.txt")), "overwritten")
         WriteFile("out/a.txt", "kept")
         Job("RadioButtonAppendNumberToDestination=True")
