@@ -447,52 +447,60 @@ Partial Public Class CopyChangedFilesMainForm
                         End If
 
                         If Me.RadioButton_CompareBinary.Checked Then
-
-                            Dim fs As IO.FileStream = System.IO.File.OpenRead(s)
-                            Dim SHA256 As System.Security.Cryptography.SHA256Managed = New System.Security.Cryptography.SHA256Managed
-                            Dim byteCalculatedHashValue As Byte() = SHA256.ComputeHash(fs)
-                            Dim strCalculatedHashValue As String = BitConverter.ToString(byteCalculatedHashValue).Replace("-", String.Empty)
-
-                            ' The key hashes the full path as UTF-16 bytes. The same file
-                            ' reached through a differently written path therefore gets its
-                            ' own entry.
-                            Dim byteS As Byte() = New System.Text.UnicodeEncoding().GetBytes(s)
-                            Dim strFilePathHash As String = String.Empty
-                            byteCalculatedHashValue = SHA256.ComputeHash(byteS)
-                            ' XML element names cannot start with a digit, but a hex hash can.
-                            ' The "a" prefix keeps every key a valid name: 32 hash bytes give
-                            ' 64 hex digits, so each key is 65 characters.
-                            strFilePathHash = "a" & BitConverter.ToString(byteCalculatedHashValue).Replace("-", String.Empty)
-
-                            Dim strCacheHashValue As String = String.Empty
-
                             Try
-                                strCacheHashValue = xmlElem.Item(strFilePathHash).InnerXml
-                            Catch ex As Exception
-                            End Try
+                                Dim fs As IO.FileStream = System.IO.File.OpenRead(s)
+                                Dim SHA256 As System.Security.Cryptography.SHA256Managed = New System.Security.Cryptography.SHA256Managed
+                                Dim byteCalculatedHashValue As Byte() = SHA256.ComputeHash(fs)
+                                Dim strCalculatedHashValue As String = BitConverter.ToString(byteCalculatedHashValue).Replace("-", String.Empty)
 
-                            ' A file with no entry reads as an empty string, which never
-                            ' equals a 64-digit hash, so new files are always marked for
-                            ' copying. A test run records no hashes, so repeated test runs
-                            ' report the same files.
-                            If strCacheHashValue <> strCalculatedHashValue Then
+                                ' The key hashes the full path as UTF-16 bytes. The same file
+                                ' reached through a differently written path therefore gets its
+                                ' own entry.
+                                Dim byteS As Byte() = New System.Text.UnicodeEncoding().GetBytes(s)
+                                Dim strFilePathHash As String = String.Empty
+                                byteCalculatedHashValue = SHA256.ComputeHash(byteS)
+                                ' XML element names cannot start with a digit, but a hex hash can.
+                                ' The "a" prefix keeps every key a valid name: 32 hash bytes give
+                                ' 64 hex digits, so each key is 65 characters.
+                                strFilePathHash = "a" & BitConverter.ToString(byteCalculatedHashValue).Replace("-", String.Empty)
 
-                                bCopyFile = True
+                                Dim strCacheHashValue As String = String.Empty
 
-                                If Not Me.CheckBox_TestRun.Checked Then
-                                    If strCacheHashValue = String.Empty Then
-                                        Dim xmlNew As Xml.XmlNode
-                                        xmlNew = xmlDoc.CreateElement(strFilePathHash)
-                                        xmlNew.InnerXml = strCalculatedHashValue
-                                        xmlElem.AppendChild(xmlNew)
-                                    Else
-                                        xmlElem.Item(strFilePathHash).InnerXml = strCalculatedHashValue
+                                Try
+                                    strCacheHashValue = xmlElem.Item(strFilePathHash).InnerXml
+                                Catch ex As Exception
+                                End Try
+
+                                ' A file with no entry reads as an empty string, which never
+                                ' equals a 64-digit hash, so new files are always marked for
+                                ' copying. A test run records no hashes, so repeated test runs
+                                ' report the same files.
+                                If strCacheHashValue <> strCalculatedHashValue Then
+
+                                    bCopyFile = True
+
+                                    If Not Me.CheckBox_TestRun.Checked Then
+                                        If strCacheHashValue = String.Empty Then
+                                            Dim xmlNew As Xml.XmlNode
+                                            xmlNew = xmlDoc.CreateElement(strFilePathHash)
+                                            xmlNew.InnerXml = strCalculatedHashValue
+                                            xmlElem.AppendChild(xmlNew)
+                                        Else
+                                            xmlElem.Item(strFilePathHash).InnerXml = strCalculatedHashValue
+                                        End If
                                     End If
                                 End If
-                            End If
 
-                            fs.Close()
-                            fs.Dispose()
+                                fs.Close()
+                                fs.Dispose()
+                            Catch Exc As Exception
+                                ' A file that cannot be read, such as one locked by another
+                                ' process, is not copied and counts as a failed copy.
+                                AddLogItem(Date.Now.ToShortDateString() & ": Failed to read file " & s)
+                                AddLogItem(Date.Now.ToShortDateString() & ": Unknown function error: " & Exc.Message)
+                                blErrorOccured = True
+                                blReadResult = True
+                            End Try
 
                         End If
 

@@ -114,6 +114,18 @@ Public Module CopyTests
         Equal(2, CopiesIn(strLog), "copies of the second run")
         Equal("a2", File.ReadAllText(Target("a.txt")), "the changed file")
         Equal("a.txt;new.txt;old.txt;sub/b.txt", Copied(), "the second run")
+
+        ' A file that another program holds locked is logged as not copied, and the run goes on.
+        Dim app As AppDriver = LaunchWithSettings(Job("RadioButton_CompareBinary=True"))
+        WaitFor(app, "LabelFilesCount", "Text", "File(s) to scan: 4")
+        Using locked As FileStream = File.Open(Source("a.txt"), FileMode.Open, FileAccess.Read, FileShare.None)
+            app.Click("ButtonCopyChanges")
+            AwaitMessage(app, "Problems reading / writing files")
+        End Using
+        app.Answer("Problems reading / writing files", "OK")
+        strLog = File.ReadAllText(Path.Combine(Path.GetTempPath(), "logitems.txt"))
+        Check(strLog.Contains("Failed to read file " & Source("a.txt")) AndAlso strLog.Contains("Total files copied: 0"), "the log: " & strLog)
+        ExitProgram(app)
     End Sub
 
     Public Sub ExistingDestinationFiles()
