@@ -1328,6 +1328,8 @@ Partial Public Class CopyChangedFilesMainForm
         RadioButtonOverWriteDestination.Enabled = False
         RadioButtonAppendNumberToDestination.Enabled = False
         RadioButton_SkipFile.Enabled = False
+        NewToolStripMenuItem.Enabled = False
+        OpenToolStripMenuItem.Enabled = False
     End Sub
 
     Private Sub FormUpdateAfterCopyChanges()
@@ -1358,6 +1360,8 @@ Partial Public Class CopyChangedFilesMainForm
         RadioButtonOverWriteDestination.Enabled = True
         RadioButtonAppendNumberToDestination.Enabled = True
         RadioButton_SkipFile.Enabled = True
+        NewToolStripMenuItem.Enabled = True
+        OpenToolStripMenuItem.Enabled = True
 
         ' Runs after the re-enabling above, so the date controls end up disabled again in
         ' binary mode.

@@ -211,12 +211,15 @@ Public Module CopyTests
         WaitFor(app, "LabelFilesCount", "Text", "File(s) to scan: 3000")
         app.Click("ButtonCopyChanges")
         WaitUntil(Function() app.Read("LabelStatus", "Text").StartsWith("Files processed:"), "the run")
+        ' File > New, were it open to a run, would empty the list that the run goes through.
+        app.Click("NewToolStripMenuItem")
         app.Click("ButtonCopyChanges")
         ' The second click ends the run from inside it, and then the run ends itself: each logs its total.
         Dim strLogFile As String = Path.Combine(Path.GetTempPath(), "logitems.txt")
         WaitUntil(Function() Regex.Matches(File.ReadAllText(strLogFile), "Total files copied").Count = 2, "the run to stop")
         Dim intCopied As Integer = Directory.GetFiles(Target()).Length
         Check(intCopied > 0 AndAlso intCopied < 3000, intCopied & " of 3000 files copied")
+        Equal(Source(), app.Read("TextBoxFrom", "Text"), "From after File > New in the run")
         Equal("False", app.Read("DateTimePickerChangedAfterDate", "Enabled"), "the date after a run in binary mode")
         ExitSaving(app)
     End Sub
