@@ -709,10 +709,10 @@ Partial Public Class CopyChangedFilesMainForm
     End Function
 
     ''' <summary>
-    ''' Each ';'-separated entry becomes a regular expression: '.' turns into a literal dot and
-    ''' '*' into '.*'. The match is case-insensitive, tested on the file name only and not
-    ''' anchored, so "*.tmp" also excludes "a.tmp.bak". Other regex characters such as '?' or
-    ''' '(' keep their regex meaning. Empty entries, as from a trailing ';', are ignored.
+    ''' Each ';'-separated entry becomes a regular expression: '*' turns into '.*', '?' into '.',
+    ''' and every other character is taken literally. The match is case-insensitive, tested on
+    ''' the file name only and not anchored, so "*.tmp" also excludes "a.tmp.bak". Empty
+    ''' entries, as from a trailing ';', are ignored.
     ''' </summary>
     Private Function ShouldSkipFile(ByVal Filepath As String) As Boolean
         ' Should return true if the file should NOT be copied, false otherwise
@@ -724,8 +724,8 @@ Partial Public Class CopyChangedFilesMainForm
             Dim intCounter As Integer
             For intCounter = strSplitArray.GetLowerBound(0) To strSplitArray.GetUpperBound(0)
 
-                Dim strTextIn As String = strSplitArray(intCounter).Replace(".", "\.")
-                strTextIn = strTextIn.Replace("*", ".*")
+                Dim strTextIn As String = System.Text.RegularExpressions.Regex.Escape(strSplitArray(intCounter))
+                strTextIn = strTextIn.Replace("\*", ".*").Replace("\?", ".")
                 If strTextIn <> String.Empty AndAlso New System.Text.RegularExpressions.Regex(strTextIn, System.Text.RegularExpressions.RegexOptions.IgnoreCase).Matches(strOnlyFilename).Count > 0 Then
                     Return True
                 End If

@@ -145,7 +145,8 @@ Public Module CopyTests
     End Sub
 
     ''' <summary>
-    ''' Patterns are ';'-separated, case-blind and not anchored; an empty one excludes nothing.
+    ''' Patterns are ';'-separated wildcards, case-blind and not anchored; an empty one excludes
+    ''' nothing.
     ''' The limit lets a file of exactly that size through.
     ''' </summary>
     Public Sub LeavesFilesOut()
@@ -157,7 +158,7 @@ Public Module CopyTests
         WriteFile("src/edge.txt", New String("x"c, 1000))
         WriteFile("src/big.txt", New String("x"c, 1001))
         Directory.CreateDirectory(Target())
-        Job("TextBoxExcludedFiles=*.tmp;SECRET*;", "TextBox_SkipIfFileIsLargerThan=1000")
+        Job("TextBoxExcludedFiles=*.tmp;?ECRET*;", "TextBox_SkipIfFileIsLargerThan=1000")
         RunJob()
         Equal("a.txt;edge.txt;sub/c.txt", Copied(), "copied files")
     End Sub
