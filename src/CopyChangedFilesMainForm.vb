@@ -783,8 +783,8 @@ Partial Public Class CopyChangedFilesMainForm
             Dim blReturnDirFound As Boolean = False
             Dim intAppendCount As Integer = 1
             While Not blReturnDirFound
-                Dim strTempReturnDir As String = strReturnDir.Substring(0, strReturnDir.LastIndexOf("."))
-                Dim strFilename As String = strReturnDir.Substring(strReturnDir.LastIndexOf("."))
+                Dim strTempReturnDir As String = strReturnDir.Substring(0, strReturnDir.Length - Path.GetExtension(strReturnDir).Length)
+                Dim strFilename As String = Path.GetExtension(strReturnDir)
                 intAppendCount += 1
                 blReturnDirFound = Not My.Computer.FileSystem.FileExists(strTempReturnDir & "-" & intAppendCount & strFilename)
 
