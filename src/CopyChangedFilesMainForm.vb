@@ -635,6 +635,7 @@ Partial Public Class CopyChangedFilesMainForm
                         End Try
                     End If
                 End If
+                z.Dispose()
             Else
                 ' This branch runs only when a run is already in progress. Clearing the flag
                 ' makes the running loop leave at its next file.
