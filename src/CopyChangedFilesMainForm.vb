@@ -1550,10 +1550,14 @@ Partial Public Class CopyChangedFilesMainForm
 
     ''' <summary>
     ''' Reformats the limit with thousands separators: 1234567 becomes 1,234,567, using the
-    ''' current culture's separator. Anything unparsable becomes 0. The stored setting is the
-    ''' plain number.
+    ''' current culture's separator. A cleared box stays empty, which means no limit; anything
+    ''' else unparsable becomes 0. The stored setting is the plain number.
     ''' </summary>
     Private Sub TextBox_SkipIfFileIsLargerThan_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextBox_SkipIfFileIsLargerThan.TextChanged
+        If Me.TextBox_SkipIfFileIsLargerThan.Text = String.Empty Then
+            AppSettingsFile.SetSetting("TextBox_SkipIfFileIsLargerThan", String.Empty)
+            Exit Sub
+        End If
 
         Dim intLimitNumber As Long = 0
 
