@@ -784,8 +784,8 @@ Partial Public Class CopyChangedFilesMainForm
             Dim blReturnDirFound As Boolean = False
             Dim intAppendCount As Integer = 1
             While Not blReturnDirFound
-                Dim strTempReturnDir As String = strReturnDir.Substring(0, strReturnDir.Length - Path.GetExtension(strReturnDir).Length)
                 Dim strFilename As String = Path.GetExtension(strReturnDir)
+                Dim strTempReturnDir As String = strReturnDir.Substring(0, strReturnDir.Length - strFilename.Length)
                 intAppendCount += 1
                 blReturnDirFound = Not My.Computer.FileSystem.FileExists(strTempReturnDir & "-" & intAppendCount & strFilename)
 
