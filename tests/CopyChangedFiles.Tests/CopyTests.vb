@@ -6,6 +6,7 @@ Imports System.Text.RegularExpressions
 ''' </summary>
 Public Module CopyTests
     Private ReadOnly Stamp As String = Date.Now.ToString("yyyy-MM-dd")
+    Private ReadOnly LogFile As String = Path.Combine(Path.GetTempPath(), "logitems.txt")
 
     Private Function Source(Optional ByVal strRelative As String = "") As String
         Return Path.Combine(Work, "src", strRelative)
@@ -39,7 +40,7 @@ Public Module CopyTests
         Using p As Process = StartExe("""" & Path.Combine(Work, "job.csf") & """")
             If Not p.WaitForExit(60000) Then p.Kill() : Throw New Exception("the unattended run did not end")
         End Using
-        Return File.ReadAllText(Path.Combine(Path.GetTempPath(), "logitems.txt"))
+        Return File.ReadAllText(LogFile)
     End Function
 
     ''' <summary>
@@ -123,7 +124,7 @@ Public Module CopyTests
             AwaitMessage(app, "Problems reading / writing files")
         End Using
         app.Answer("Problems reading / writing files", "OK")
-        strLog = File.ReadAllText(Path.Combine(Path.GetTempPath(), "logitems.txt"))
+        strLog = File.ReadAllText(LogFile)
         Check(strLog.Contains("Failed to read file " & Source("a.txt")) AndAlso strLog.Contains("Total files copied: 0"), "the log: " & strLog)
         ExitProgram(app)
     End Sub
@@ -216,8 +217,7 @@ Public Module CopyTests
         app.Click("NewToolStripMenuItem")
         app.Click("ButtonCopyChanges")
         ' The second click ends the run from inside it, and then the run ends itself: each logs its total.
-        Dim strLogFile As String = Path.Combine(Path.GetTempPath(), "logitems.txt")
-        WaitUntil(Function() Regex.Matches(File.ReadAllText(strLogFile), "Total files copied").Count = 2, "the run to stop")
+        WaitUntil(Function() Regex.Matches(File.ReadAllText(LogFile), "Total files copied").Count = 2, "the run to stop")
         Dim intCopied As Integer = Directory.GetFiles(Target()).Length
         Check(intCopied > 0 AndAlso intCopied < 3000, intCopied & " of 3000 files copied")
         Equal(Source(), app.Read("TextBoxFrom", "Text"), "From after File > New in the run")
@@ -239,12 +239,11 @@ Public Module CopyTests
         app.Answer("Problems reading / writing files", "OK")
         Equal("1", app.Read("MainTabControl", "SelectedIndex"), "the tab shown")
         Check(app.Read("ListBoxLog", "SelectedItem").EndsWith("Total files copied: 1 files copied"), "the log list ends with " & app.Read("ListBoxLog", "SelectedItem"))
-        Dim strLogFile As String = Path.Combine(Path.GetTempPath(), "logitems.txt")
-        Check(File.ReadAllText(strLogFile).Contains("CopyFile resulted in APIError: 5"), "the log file: " & File.ReadAllText(strLogFile))
+        Check(File.ReadAllText(LogFile).Contains("CopyFile resulted in APIError: 5"), "the log file: " & File.ReadAllText(LogFile))
         Equal("b", File.ReadAllText(Target(Stamp & "/sub/b.txt")), "the file that could be copied")
         app.Click("Button_OpenLogFile")
         WaitUntil(Function() File.Exists(strCalls), "explorer.exe")
-        Equal(strLogFile, File.ReadAllText(strCalls).Trim(), "what explorer.exe was handed")
+        Equal(LogFile, File.ReadAllText(strCalls).Trim(), "what explorer.exe was handed")
         ExitProgram(app)
     End Sub
 
