@@ -60,7 +60,7 @@ Partial Public Class CopyChangedFilesMainForm
     Public Shared Function CopyFile(ByVal lpExistingFileName As String, ByVal lpNewFileName As String, ByVal bFailIfExists As Boolean) As Boolean
     End Function
 
-    <DllImport("kernel32.dll", EntryPoint:="CreateDirectoryK32", CharSet:=CharSet.Auto, SetLastError:=True)>
+    <DllImport("kernel32.dll", EntryPoint:="CreateDirectory", CharSet:=CharSet.Auto, SetLastError:=True)>
     Public Shared Function CreateDirectoryK32(ByVal lpPathName As String, ByVal lpSecurityAttributes As CopyChangedFilesMainForm.SecurityAttributes) As Boolean
     End Function
 
