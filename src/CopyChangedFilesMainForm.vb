@@ -784,13 +784,13 @@ Partial Public Class CopyChangedFilesMainForm
             Dim blReturnDirFound As Boolean = False
             Dim intAppendCount As Integer = 1
             While Not blReturnDirFound
-                Dim strFilename As String = Path.GetExtension(strReturnDir)
-                Dim strTempReturnDir As String = strReturnDir.Substring(0, strReturnDir.Length - strFilename.Length)
+                Dim strExtension As String = Path.GetExtension(strReturnDir)
+                Dim strTempReturnDir As String = strReturnDir.Substring(0, strReturnDir.Length - strExtension.Length)
                 intAppendCount += 1
-                blReturnDirFound = Not My.Computer.FileSystem.FileExists(strTempReturnDir & "-" & intAppendCount & strFilename)
+                blReturnDirFound = Not My.Computer.FileSystem.FileExists(strTempReturnDir & "-" & intAppendCount & strExtension)
 
                 If blReturnDirFound Then
-                    strReturnDir = strTempReturnDir & "-" & intAppendCount & strFilename
+                    strReturnDir = strTempReturnDir & "-" & intAppendCount & strExtension
                 End If
             End While
         End If
