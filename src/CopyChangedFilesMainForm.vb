@@ -22,9 +22,9 @@ Partial Public Class CopyChangedFilesMainForm
     Private strToDirDateAppend As String = String.Empty
     Private blErrorOccured As Boolean = False
     ''' <summary>
-    ''' True only for a command-line run; it forces the copy to build its own file list.
+    ''' A command-line run forces the copy to build its own file list.
     ''' </summary>
-    Private blAddFileToFolder As Boolean = False
+    Private blCommandLineRun As Boolean = False
     ''' <summary>
     ''' semNewScan counts pending rescan requests; semUpdateFilesCount guards the scan flags.
     ''' </summary>
@@ -323,9 +323,9 @@ Partial Public Class CopyChangedFilesMainForm
                     AddHandler z.ZipError, AddressOf z_ZipError
                 End If
 
-                ' blAddFileToFolder is set only for command-line runs, where no background
-                ' scan was requested, so the list must be built here.
-                If Me.CheckBoxScanBeforeCopy.Checked Or blAddFileToFolder Then
+                ' A command-line run requested no background scan, so the list must be
+                ' built here.
+                If Me.CheckBoxScanBeforeCopy.Checked Or blCommandLineRun Then
                     AddLogItem(Date.Now.ToShortDateString() & ": Scanning directories...")
 
                     Me.ListBoxLog.SelectedIndex = Me.ListBoxLog.Items.Count - 1
@@ -1030,19 +1030,19 @@ Partial Public Class CopyChangedFilesMainForm
             ' runs, and the form closes after it.
             If cmdLine.Length > 1 Then
                 If My.Computer.FileSystem.FileExists(cmdLine(1)) Then
-                    blAddFileToFolder = True
+                    blCommandLineRun = True
                     AddDateTimeRelatedToDestination()
                     UpdateFilesCount()
                     UpdateFilesCountIsScanning()
                     Me.CommandLineTimer.Enabled = True
                     Exit Sub
                 End If
-                blAddFileToFolder = False
+                blCommandLineRun = False
             End If
 
             ' Interactive start: one background scan fills the file list and then enables the
             ' copy buttons.
-            If Not AppSettingsFile.IsLoading() And Not blAddFileToFolder Then InitiateNewScan()
+            If Not AppSettingsFile.IsLoading() And Not blCommandLineRun Then InitiateNewScan()
 
         Catch ex As Exception
             AddLogItem(ex.Message)
